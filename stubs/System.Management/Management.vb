@@ -1,7 +1,6 @@
 ' A stand-in for WMI, which Linux lacks: it answers "SELECT * FROM <class>" and class paths with
 ' the instances listed in the text file that WMI_REPOSITORY names. A line [ClassName] begins an
 ' instance, and Name=Value lines below it give its properties.
-Imports System.IO
 
 Public Class ObjectQuery
     Public ReadOnly Property QueryString As String
