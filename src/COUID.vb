@@ -78,8 +78,8 @@ Module COUID
 
         ' Only the first processor is read. With no instances the result stays empty.
         For Each mo In mocIC
-            ' A null ProcessorId value throws here, and nothing in this function catches it.
-            Result = mo.Properties("processorID").Value.ToString
+            ' A null ProcessorId value gives an empty result.
+            Result = Convert.ToString(mo.Properties("processorID").Value)
 
             Exit For
         Next
@@ -129,7 +129,7 @@ Module COUID
         Dim mo As ManagementObject
         Dim mocIC As ManagementObjectCollection = mc_anymc.GetInstances
         For Each mo In mocIC
-            Result = mo.Properties("processorID").Value.ToString
+            Result = Convert.ToString(mo.Properties("processorID").Value)
             Exit For
         Next
         MsgBox(Result, vbInformation, "CPU ID")

@@ -16,13 +16,16 @@ Public Class WmiTests
         UseRepository("[Win32_Processor]", "ProcessorId=FIRST", "[Win32_Processor]", "ProcessorId=SECOND")
         Assert.Equal("FIRST", COUID.GetCPUID())
 
+        UseRepository("[Win32_Processor]", "Name=VM")
+        Assert.Equal("", COUID.GetCPUID())
+
         UseRepository("[Win32_BaseBoard]", "SerialNumber=1")
         Assert.Equal("", COUID.GetCPUID())
     End Sub
 
-    <Fact>
-    Public Sub MainShowsAndSavesTheProcessorID()
-        UseRepository("[Win32_Processor]", "ProcessorId=ABC123")
+    <Theory, InlineData("ProcessorId=ABC123", "ABC123"), InlineData("Name=VM", "")>
+    Public Sub MainShowsAndSavesTheProcessorID(ByVal line As String, ByVal id As String)
+        UseRepository("[Win32_Processor]", line)
         Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Directory.CreateDirectory(Path.Combine(folder, "app.cache", "Database"))
         Dim title As String = Nothing
@@ -43,8 +46,8 @@ Public Class WmiTests
         End Try
 
         Assert.Equal("CPU ID", title)
-        Assert.Equal("ABC123", COUID.INI_ReadValueFromFile("CPUid", "Value", "",
-                                                           Path.Combine(folder, "app.cache", "Database", "CPUid.db")))
+        Assert.Equal(id, COUID.INI_ReadValueFromFile("CPUid", "Value", "none",
+                                                     Path.Combine(folder, "app.cache", "Database", "CPUid.db")))
     End Sub
 
 End Class
