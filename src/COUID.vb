@@ -68,16 +68,16 @@ Module COUID
     Public Function GetCPUID() As String
 
         Dim Result As String = String.Empty
-        Dim mc_anymc As New ManagementClass("win32_processor")
+        Dim processorClass As New ManagementClass("win32_processor")
 
         Dim mo As ManagementObject
-        Dim mocIC As ManagementObjectCollection
+        Dim processors As ManagementObjectCollection
 
-        mocIC = mc_anymc.GetInstances
+        processors = processorClass.GetInstances
 
 
         ' Only the first processor is read. With no instances the result stays empty.
-        For Each mo In mocIC
+        For Each mo In processors
             ' A null ProcessorId value gives an empty result.
             Result = Convert.ToString(mo.Properties("processorID").Value)
 
@@ -125,10 +125,10 @@ Module COUID
     Public Sub Main()
 
         Dim Result As String = String.Empty
-        Dim mc_anymc As New ManagementClass("win32_processor")
+        Dim processorClass As New ManagementClass("win32_processor")
         Dim mo As ManagementObject
-        Dim mocIC As ManagementObjectCollection = mc_anymc.GetInstances
-        For Each mo In mocIC
+        Dim processors As ManagementObjectCollection = processorClass.GetInstances
+        For Each mo In processors
             Result = Convert.ToString(mo.Properties("processorID").Value)
             Exit For
         Next
