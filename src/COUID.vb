@@ -135,7 +135,7 @@ Module COUID
         MsgBox(Result, vbInformation, "CPU ID")
         ' The relative path is resolved against the current working directory, and the result of
         ' the write is ignored.
-        INIDatei.WritePrivateProfileString("CPUid", "Value", Result.ToString, "app.cache\Database\CPUid.db")
+        INIDatei.WritePrivateProfileString("CPUid", "Value", Result, "app.cache\Database\CPUid.db")
 
     End Sub
 
